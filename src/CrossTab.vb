@@ -42,6 +42,7 @@ Namespace ASPNET.StarterKit.Reports
         Private Sub BindQuarters()
             QuartersList.DataSource = New Integer() {1, 2, 3, 4}
             QuartersList.DataBind()
+            PrintButton.Visible = True
         End Sub
 
         ''' <summary>

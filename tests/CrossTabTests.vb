@@ -71,4 +71,13 @@ Public Class CrossTabTests
         Assert.Equal(HttpStatusCode.InternalServerError, response.StatusCode)
         Assert.Contains("HttpRequestValidationException", response.Content.ReadAsStringAsync().Result)
     End Sub
+
+    <Fact>
+    Public Sub PrintLinkCallsPrintFromTheScriptAndTheStyleSheetIsServed()
+        Dim page = GetPage()
+        Assert.Matches("<a id=""PrintButton"" class=""printbutton"" href=""javascript:Print\(\)"">Print</a>", page)
+        Dim base As New Uri(ReportUrl)
+        Assert.Contains("function Print()", Client.GetStringAsync(New Uri(base, Regex.Match(page, "<script src=""([^""]+)""").Groups(1).Value)).Result)
+        Assert.Contains(".ItemStyleRight", Client.GetStringAsync(New Uri(base, Regex.Match(page, "<link href=""([^""]+)""").Groups(1).Value)).Result)
+    End Sub
 End Class

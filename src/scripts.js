@@ -1,0 +1,4 @@
+// Called by the report's Print link.
+function Print() {
+    window.print();
+}
