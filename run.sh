@@ -61,6 +61,4 @@ for i in $(seq 120); do
     curl -sf -o /dev/null "$url" && break
     sleep 1
 done
-status=0
-dotnet test tests/ReportTests.vbproj --nologo || status=$?
-exit $status
+dotnet test tests/ReportTests.vbproj --nologo
