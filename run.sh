@@ -49,7 +49,8 @@ fastcgi-mono-server4 /applications=/Reports:"$root/src" /socket=tcp:127.0.0.1:90
 pids=$!
 nginx -c "$work/nginx.conf" -g 'daemon off;' &
 pids="$pids $! $pg_pid"
-trap 'kill $pids 2>/dev/null' EXIT
+# PostgreSQL shuts down after the kill returns: wait for it, so that a next run finds it down.
+trap 'kill $pids 2>/dev/null; while [ -n "$pg_pid" ] && kill -0 "$pg_pid" 2>/dev/null; do sleep 1; done' EXIT
 url=http://127.0.0.1:8080/Reports/CrossTab.aspx
 echo "Serving $url"
 
