@@ -192,7 +192,7 @@ Namespace ASP
             container = DirectCast(literal.BindingContainer, DataGridItem)
             ' MMMM gives the full month name in the current culture. For example, an OrderDate in
             ' March renders as "March".
-            literal.SetDataBoundString(0, Convert.ToString(String.Format("{0:MMMM}", DataBinder.Eval(container.DataItem, "OrderDate"))))
+            literal.SetDataBoundString(0, String.Format("{0:MMMM}", DataBinder.Eval(container.DataItem, "OrderDate")))
         End Sub
 
         Private Sub __BuildControl__control11(ByVal __ctrl As Control)
